@@ -99,7 +99,6 @@ Public Class Form1
                 iStage = 0
 
                 If Err.Number <> 0 Or Not fso.FolderExists(dtlFoldername) Then
-                    dtlFolder = fso.CreateFolder(mivivoFoldername & "\GeneratedFlightDocs\NAIPS\")
                     dtlFolder = fso.CreateFolder(dtlFoldername)
                     If fso.FileExists(dtlFoldername & "MelriLix.dtl") Then
                         DTLFile = fso.OpenTextFile(dtlFoldername & "MelriLix.dtl", 1)  'open for reading
@@ -156,7 +155,6 @@ Public Class Form1
             Try
                 dtlFoldername = mivivoFoldername & "\GeneratedFlightDocs\NAIPS\"
                 If Err.Number <> 0 Or Not fso.FolderExists(dtlFoldername) Then
-                    dtlFolder = fso.CreateFolder(mivivoFoldername & "\GeneratedFlightDocs\NAIPS\")
                     dtlFolder = fso.CreateFolder(dtlFoldername)
                 End If
                 ' Overwrite is True, so a first or only stage replaces any earlier file and its

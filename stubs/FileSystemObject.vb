@@ -12,7 +12,9 @@ Public Class FileSystemObject
         Return IO.Directory.Exists(path)
     End Function
 
+    ''' <summary>Creates a folder. As in the component, a folder that already exists is an error.</summary>
     Public Function CreateFolder(ByVal path As String) As IO.DirectoryInfo
+        If IO.Directory.Exists(path) Then Throw New IO.IOException("File already exists")
         Return IO.Directory.CreateDirectory(path)
     End Function
 
