@@ -206,6 +206,7 @@ Public Class Form1
         ' A point that is not an ICAO airport goes out as ZZZZ. depICAO and arrICAO record this,
         ' so that ODE, ODS and SARLOCN later carry the lat/lon instead.
         If xml_node2.Text = "airport" And xml_node3.Text = "Y" Then
+            depICAO = True
             DTLFile.WriteLine("DEP=" & xml_node.Text)
         Else
             depICAO = False
@@ -258,6 +259,7 @@ Public Class Form1
         xml_node3 = objXMLDoc.documentElement.selectSingleNode("META/Arrival/DetailedObjectInfo/AirportData/IsICAOAirportYN")
 
         If xml_node2.Text = "airport" And xml_node3.Text = "Y" Then
+            arrICAO = True
             DTLFile.WriteLine("DEST=" & xml_node.Text)
         Else
             arrICAO = False

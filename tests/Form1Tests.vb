@@ -124,16 +124,24 @@ SARLOCN=YBLT
     End Sub
 
     <Fact>
-    Public Sub PointsThatAreNotICAOAirportsGoOutAsZZZZWithTheirLatLon()
+    Public Sub PointsThatAreNotICAOAirportsGoOutAsZZZZWithTheirLatLonUntilTheNextRun()
         Using run As New ProgramRun
             run.WriteNavLog(icaoAirports:="N", tas:="95")
             run.Start()
             run.Click("Continue")
-            run.Click("No")
-            Assert.True(run.Ended())
+            run.Click("Yes")
+            Assert.Null(run.FindWindow("NAIPS Flight Notification", 3))
             Assert.Equal({"DEP=ZZZZ", "DEST=ZZZZ"}, Lines(run.DtlFile, "DE"))
             Assert.Equal({"ODE=3759S14505E", "ODS=3735S14348E", "SARLOCN=3735S14348E"}, Lines(run.DtlFile, "O").Concat(Lines(run.DtlFile, "SARLOCN=")))
             Assert.Equal({"SPEED=N0095"}, Lines(run.DtlFile, "SPEED="))
+
+            ' The form stays after Yes, so a second Continue converts a log with ICAO airports.
+            run.WriteNavLog()
+            run.Click("Continue")
+            run.Click("No")
+            Assert.True(run.Ended())
+            Assert.Equal({"DEP=YMMB", "DEST=YBLT"}, Lines(run.DtlFile, "DE"))
+            Assert.Equal({"SARLOCN=YBLT"}, Lines(run.DtlFile, "O").Concat(Lines(run.DtlFile, "SARLOCN=")))
         End Using
     End Sub
 
