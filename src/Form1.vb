@@ -105,9 +105,9 @@ Public Class Form1
                         Do
                             lineStr = DTLFile.ReadLine
                             ' Every STAGE line overwrites iStage, so the last one in the file
-                            ' wins. Only the single character after "STAGE=" is read: "STAGE=3"
-                            ' gives 3, and the new stage below is written as STAGE=4.
-                            If Strings.Left(lineStr, 5) = "STAGE" Then iStage = Mid(lineStr, 7, 1)
+                            ' wins. The number after "STAGE=" is read: "STAGE=3" gives 3, and the
+                            ' new stage below is written as STAGE=4.
+                            If Strings.Left(lineStr, 5) = "STAGE" Then iStage = Mid(lineStr, 7)
                         Loop Until DTLFile.AtEndOfStream
                         DTLFile.Close()
 
@@ -138,7 +138,7 @@ Public Class Form1
                     DTLFile = fso.OpenTextFile(dtlFoldername & "MelriLix.dtl", 1)  'open for reading
                     Do
                         lineStr = DTLFile.ReadLine
-                        If Strings.Left(lineStr, 5) = "STAGE" Then iStage = Mid(lineStr, 7, 1)
+                        If Strings.Left(lineStr, 5) = "STAGE" Then iStage = Mid(lineStr, 7)
                     Loop Until DTLFile.AtEndOfStream
                     DTLFile.Close()
 
