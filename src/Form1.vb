@@ -7,9 +7,9 @@
 Public Class Form1
     Public Declare Function ShellExecute Lib "shell32.dll" Alias "ShellExecuteA" (ByVal hwnd As IntPtr, ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Integer) As IntPtr
 
-    Public Browsa2 As Form2
-    Public Browsa3 As Form3
-    Public Browsa2IsLogin As Boolean
+    Public Browser2 As Form2
+    Public Browser3 As Form3
+    Public Browser2IsLogin As Boolean
     Public mivivoFoldername As String
     Dim LoginURL As String
     Dim NISUsername As String, NISPassword As String, NotificationURL As String
@@ -535,13 +535,13 @@ Public Class Form1
         End If
         If launchNIS = MsgBoxResult.Yes Then
             ' LoginToNIS clears this flag once it has run.
-            Browsa2IsLogin = True
+            Browser2IsLogin = True
             Try
-                Browsa2 = New Form2
-                Browsa2.WebBrowser1.Url = New Uri(LoginURL)
+                Browser2 = New Form2
+                Browser2.WebBrowser1.Url = New Uri(LoginURL)
                 ' The login page loads in a hidden form. The credentials are filled in by
                 ' LoginToNIS.
-                Browsa2.Hide()
+                Browser2.Hide()
 
             Catch ex As Exception
                 MsgBox("Unable to access NIS at this time. MelriLix.dtl has been saved to your Desktop for opening in NIS when it becomes available.", vbOKOnly, "NAIPS Flight Notification")
@@ -608,23 +608,23 @@ Public Class Form1
 
         Try
 
-            Browsa2IsLogin = False
+            Browser2IsLogin = False
             ' The collection is fetched again before each pass over the page's inputs.
-            elems = Browsa2.WebBrowser1.Document.GetElementsByTagName("Input")
+            elems = Browser2.WebBrowser1.Document.GetElementsByTagName("Input")
             For Each elem In elems
                 celem = elem.GetAttribute("name").ToString
                 If celem = "UserName" Then elem.SetAttribute("Value", NISUsername)
 
             Next
 
-            elems = Browsa2.WebBrowser1.Document.GetElementsByTagName("Input")
+            elems = Browser2.WebBrowser1.Document.GetElementsByTagName("Input")
             For Each elem2 In elems
                 celem2 = elem2.GetAttribute("name").ToString
                 If celem2 = "Password" Then elem2.SetAttribute("Value", NISPassword)
 
             Next
 
-            elems = Browsa2.WebBrowser1.Document.GetElementsByTagName("Input")
+            elems = Browser2.WebBrowser1.Document.GetElementsByTagName("Input")
             For Each elem3 In elems
                 If elem3.GetAttribute("value").Equals("Submit") Then
                     elem3.InvokeMember("click")
@@ -644,10 +644,10 @@ Public Class Form1
     Public Sub BrowseNotification()
         Try
 
-            Browsa3 = New Form3
-            Browsa3.WebBrowser1.Url = New Uri(NotificationURL)
-            Browsa3.WebBrowser1.Refresh()
-            Browsa3.Show()
+            Browser3 = New Form3
+            Browser3.WebBrowser1.Url = New Uri(NotificationURL)
+            Browser3.WebBrowser1.Refresh()
+            Browser3.Show()
         Catch ex As Exception
             MsgBox("Unable to access NIS at this time. MelriLix.dtl has been saved to your Desktop for opening in NIS when it becomes available.", vbOKOnly, "NAIPS Flight Notification")
             End

@@ -5,7 +5,7 @@
 Public Class Form2
 
     Private Sub WebBrowser1_DocumentCompleted(ByVal sender As System.Object, ByVal e As System.Windows.Forms.WebBrowserDocumentCompletedEventArgs) Handles WebBrowser1.DocumentCompleted
-        If Form1.Browsa2IsLogin Then
+        If Form1.Browser2IsLogin Then
             Form1.LoginToNIS()
         Else
             Form1.BrowseNotification()
