@@ -14,11 +14,11 @@ Public Class Form1
     Dim LoginURL As String
     Dim NISUsername As String, NISPassword As String, NotificationURL As String
     Dim isICAOYN(50), toICAO(50), tolatlon(50), toname(50), totype(50)
-    Dim dtlFolder, dtlFoldername, launchNIS, length, lib_total, runCmd, singlestage, seg_limit, start, total_length, arrID, depID, fso, date_txt, DTLFile, dtl_txt, err_txt, filesys, lineStr, objXMLDoc, returncode, route, sigpts, waypos, WshShell, _
+    Dim dtlFolder, dtlFoldername, launchNIS, length, lib_total, singlestage, seg_limit, start, total_length, fso, date_txt, DTLFile, dtl_txt, err_txt, filesys, lineStr, objXMLDoc, route, sigpts, waypos, _
     depICAO, arrICAO As Object
     Dim iAirport, iSegment, iStage, response As Integer
     Dim hwnd As Long
-    Dim node_list, node_list2, node_txt, xmlfilename, xml_node, xml_node2, xml_node3 As Object
+    Dim node_list, node_txt, xmlfilename, xml_node, xml_node2, xml_node3 As Object
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
