@@ -117,7 +117,7 @@ Public Class Form1
                         DTLFile.WriteLine("STAGE=" & iStage + 1)
                     Else
                         DTLFile = fso.CreateTextFile(dtlFoldername & "MelriLix.dtl", True)
-                        err_txt = MsgBox("A NAIPS file with existing stages could not be found." & Chr(13) & _
+                        err_txt = MsgBox("A NAIPS file with existing stages could not be found." & vbCr & _
                                          "A single stage file for this flightplan only, will be created.")
                         ' With no earlier stages to append to, the run falls back to single stage,
                         ' so the final prompt reports a single-stage file.
@@ -127,7 +127,7 @@ Public Class Form1
                         DTLFile.WriteLine("STAGE=1")
                     End If
                 ElseIf Not fso.FileExists(dtlFoldername & "MelriLix.dtl") Then
-                    err_txt = MsgBox("A file with existing stages could not be found in the NAIPS default folder." & Chr(13) & _
+                    err_txt = MsgBox("A file with existing stages could not be found in the NAIPS default folder." & vbCr & _
                                          "A single stage file for this flightplan only, will be created.")
                     DTLFile = fso.CreateTextFile(dtlFoldername & "MelriLix.dtl", True)
                     singlestage = MsgBoxResult.Yes
@@ -525,12 +525,12 @@ Public Class Form1
                                     System.Environment.GetFolderPath(Environment.SpecialFolder.Desktop) & "\MelriLix.dtl", True)
 
         If singlestage = MsgBoxResult.Yes Then
-            launchNIS = MsgBox("A single-stage MelriLix.dtl has been created." & Chr(13) & Chr(13) & _
+            launchNIS = MsgBox("A single-stage MelriLix.dtl has been created." & vbCr & vbCr & _
                                "Launch NIS?", vbYesNo, "NAIPS Flight Notification")
         ElseIf singlestage = MsgBoxResult.No Then
             ' iStage still holds the last stage number read from the file, so iStage + 1 is the
             ' stage count including the one just added.
-            launchNIS = MsgBox("MelriLix.dtl now has " & iStage + 1 & " stages." & Chr(13) & Chr(13) & _
+            launchNIS = MsgBox("MelriLix.dtl now has " & iStage + 1 & " stages." & vbCr & vbCr & _
                                "Launch NIS?", vbYesNo, "NAIPS Flight Notification")
         End If
         If launchNIS = MsgBoxResult.Yes Then
